@@ -42,6 +42,10 @@ Partial Public Class Login
 
 
         If Not Me.Page.IsPostBack Then
+            'give up the session the browser brought, so that the login gets a session id the server issues
+            Session.Abandon()
+            Response.Cookies.Add(New HttpCookie("ASP.NET_SessionId", ""))
+
             Dim proxy = New AppGlobalClient
             Me.lblPoweredBy.Text = proxy.GetPoweredBy()
             proxy.Close()

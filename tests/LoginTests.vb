@@ -8,8 +8,8 @@ Public Class LoginTests
     End Sub
 
     ' Opens the page as a browser does, then posts it back with its view state and the given fields.
-    Private Function PostBack(fields As Dictionary(Of String, String)) As HttpResponseMessage
-        Dim browser As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = New CookieContainer})
+    Private Function PostBack(fields As Dictionary(Of String, String), Optional cookies As CookieContainer = Nothing) As HttpResponseMessage
+        Dim browser As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = If(cookies, New CookieContainer)})
         Dim page = browser.GetStringAsync(Site.Address).Result
         For Each name In {"__VIEWSTATE", "__EVENTVALIDATION"}
             fields(name) = Regex.Match(page, $"id=""{name}"" value=""([^""]*)""").Groups(1).Value
@@ -17,8 +17,8 @@ Public Class LoginTests
         Return browser.PostAsync(Site.Address, New FormUrlEncodedContent(fields)).Result
     End Function
 
-    Private Function LogIn(account As String, password As String) As HttpResponseMessage
-        Return PostBack(New Dictionary(Of String, String) From {{"uxAccountNumber", account}, {"uxPassword", password}, {"btnSubmit", "Login"}})
+    Private Function LogIn(account As String, password As String, Optional cookies As CookieContainer = Nothing) As HttpResponseMessage
+        Return PostBack(New Dictionary(Of String, String) From {{"uxAccountNumber", account}, {"uxPassword", password}, {"btnSubmit", "Login"}}, cookies)
     End Function
 
     <Fact>
@@ -39,6 +39,17 @@ Public Class LoginTests
     <InlineData("nohosttype", "/Error.aspx?id=Please+configure+the+Host+Account+Type+Code")>
     Public Sub LoggingInRedirectsByUser(account As String, location As String)
         Assert.Equal(location, LogIn(account, "help123").Headers.Location.OriginalString)
+    End Sub
+
+    <Fact>
+    Public Sub LoggingInAfterAnEarlierVisitGetsANewSessionId()
+        Dim cookies As New CookieContainer
+        LogIn("user", "wrong", cookies)
+        Dim earlier = cookies.GetCookies(New Uri(Site.Address))("ASP.NET_SessionId").Value
+        LogIn("user", "help123", cookies)
+        Dim current = cookies.GetCookies(New Uri(Site.Address))("ASP.NET_SessionId").Value
+        Assert.NotEmpty(current)
+        Assert.NotEqual(earlier, current)
     End Sub
 
     <Fact>
