@@ -46,6 +46,7 @@ Namespace MelleLio.WsHelpDesk.Proxy
         End Function
 
         Public Function Authenticate(loginName As String, password As String, sessionId As String, loginInfo As String) As DataSet
+            Call New Xml.XmlDocument().LoadXml(loginInfo) ' the login info comes as an XML document
             Dim user = RowsOf(Load().Tables("AuthDataTable"), "LoginName", loginName)
             If user.Rows.Count = 0 OrElse user.Rows(0)("Password").ToString() <> password Then
                 Throw New ApplicationException("Invalid account number or password.")

@@ -8,17 +8,17 @@ Public Class LoginTests
     End Sub
 
     ' Opens the page as a browser does, then posts it back with its view state and the given fields.
-    Private Function PostBack(fields As Dictionary(Of String, String), Optional cookies As CookieContainer = Nothing) As HttpResponseMessage
+    Private Function PostBack(fields As Dictionary(Of String, String), Optional cookies As CookieContainer = Nothing, Optional query As String = "") As HttpResponseMessage
         Dim browser As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False, .CookieContainer = If(cookies, New CookieContainer)})
-        Dim page = browser.GetStringAsync(Site.Address).Result
+        Dim page = browser.GetStringAsync(Site.Address & query).Result
         For Each name In {"__VIEWSTATE", "__EVENTVALIDATION"}
             fields(name) = Regex.Match(page, $"id=""{name}"" value=""([^""]*)""").Groups(1).Value
         Next
-        Return browser.PostAsync(Site.Address, New FormUrlEncodedContent(fields)).Result
+        Return browser.PostAsync(Site.Address & query, New FormUrlEncodedContent(fields)).Result
     End Function
 
-    Private Function LogIn(account As String, password As String, Optional cookies As CookieContainer = Nothing) As HttpResponseMessage
-        Return PostBack(New Dictionary(Of String, String) From {{"uxAccountNumber", account}, {"uxPassword", password}, {"btnSubmit", "Login"}}, cookies)
+    Private Function LogIn(account As String, password As String, Optional cookies As CookieContainer = Nothing, Optional query As String = "") As HttpResponseMessage
+        Return PostBack(New Dictionary(Of String, String) From {{"uxAccountNumber", account}, {"uxPassword", password}, {"btnSubmit", "Login"}}, cookies, query)
     End Function
 
     <Fact>
@@ -39,6 +39,11 @@ Public Class LoginTests
     <InlineData("nohosttype", "/Error.aspx?id=Please+configure+the+Host+Account+Type+Code")>
     Public Sub LoggingInRedirectsByUser(account As String, location As String)
         Assert.Equal(location, LogIn(account, "help123").Headers.Location.OriginalString)
+    End Sub
+
+    <Fact>
+    Public Sub LoggingInFromALinkWithTwoQueryValuesRedirects()
+        Assert.Equal("/AccountDetails.aspx", LogIn("user", "help123", query:="?reason=timeout&erStr=again").Headers.Location.OriginalString)
     End Sub
 
     <Fact>
