@@ -80,12 +80,12 @@ Partial Public Class Login
 
                 If ConfigurationManager.ConnectionStrings(ConfigManager.ConnectionStringName) IsNot Nothing Then
                     cstring = ConfigurationManager.ConnectionStrings(ConfigManager.ConnectionStringName).ConnectionString
-                    uxSecureInfo.Text = uxSecureInfo.Text + "<br/>" + "branch: " + cstring.Split(";"c, "="c)(1) & "@" & cstring.Split(";"c, "="c)(3)
+                    uxSecureInfo.Text = uxSecureInfo.Text + "<br/>" + "branch: " + New SqlClient.SqlConnectionStringBuilder(cstring).DataSource & "@" & New SqlClient.SqlConnectionStringBuilder(cstring).InitialCatalog
                 End If
 
                 If ConfigurationManager.ConnectionStrings("BankHoConnectionString") IsNot Nothing Then 'for showing the HO value along with the branch
                     cstring = ConfigurationManager.ConnectionStrings("BankHoConnectionString").ConnectionString
-                    uxSecureInfo.Text = uxSecureInfo.Text + "<br/>" + "ho: " + cstring.Split(";"c, "="c)(1) & "@" & cstring.Split(";"c, "="c)(3)
+                    uxSecureInfo.Text = uxSecureInfo.Text + "<br/>" + "ho: " + New SqlClient.SqlConnectionStringBuilder(cstring).DataSource & "@" & New SqlClient.SqlConnectionStringBuilder(cstring).InitialCatalog
                 End If
             Catch ex As Exception
                 uxSecureInfo.Text = uxSecureInfo.Text & "<br/>" & ex.Message
