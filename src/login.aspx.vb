@@ -164,12 +164,12 @@ Partial Public Class Login
 
             '-----------------------------------------------------------------------------
             If dtTable.Rows(0)("userLastLogInTime").ToString() = "" Then
-                Dim timestamptempvar = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                timestampofloginfail = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
             Else
                 Try
                     timestampofloginfail = Format(Convert.ToDateTime(dtTable.Rows(0)("userLastLogInTime").ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
                 Catch ex As Exception
-                    Dim timestamptempvar = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                    timestampofloginfail = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
                 End Try
                 Session("userlogtime") = timestampofloginfail
             End If
