@@ -53,6 +53,7 @@ Partial Public Class Login
             Dim dsData As DataSet
             Dim clientService As New AuthenticationClient
             dsData = clientService.getThemeDetails
+            clientService.Close()
             If (dsData.Tables.Count > 0 AndAlso dsData.Tables(0).Rows.Count > 0) Then
                 Session("Theme") = dsData.Tables(0).Rows(0)("ThemeName").ToString()
             End If
@@ -121,6 +122,7 @@ Partial Public Class Login
             Session.Clear()
             Dim clientservice3 As New AuthenticationClient
             dstheme = clientservice3.getThemeDetails
+            clientservice3.Close()
             If (dstheme.Tables.Count > 0 AndAlso dstheme.Tables(0).Rows.Count > 0) Then
                 Session("Theme") = dstheme.Tables(0).Rows(0)("ThemeName").ToString()
             End If
