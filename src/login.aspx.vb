@@ -99,8 +99,7 @@ Partial Public Class Login
 
         If Me.Page.IsPostBack AndAlso Not String.IsNullOrEmpty(System.Configuration.ConfigurationSettings.AppSettings.Get("bytes_transfer")) AndAlso CBool(System.Configuration.ConfigurationSettings.AppSettings.Get("bytes_transfer")) Then
             Try
-                Dim FormatStringString As String = "{0} {1} : {2} {3}"
-                Dim strlogcontent = String.Format(FormatStringString, Now.ToString(), Request.ContentLength, Request.Path, vbCrLf)
+                Dim strlogcontent = String.Format("{0} {1} : {2} {3}", Now.ToString(), Request.ContentLength, Request.Path, vbCrLf)
                 System.IO.File.AppendAllText(Server.MapPath("~/bytes_transfer.log"), strlogcontent)
             Catch ex As Exception
                 uxSecureInfo.Text = uxSecureInfo.Text & "<br/>" & ex.Message
