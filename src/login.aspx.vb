@@ -109,7 +109,7 @@ Partial Public Class Login
     End Sub
 
     Protected Sub btnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
-        Dim timestampofloginfail As DateTime
+        Dim userLastLogInTime As DateTime
         Dim str As New StringBuilder
         Dim IsNeverChangedPwd As Boolean
 
@@ -165,17 +165,17 @@ Partial Public Class Login
 
             '-----------------------------------------------------------------------------
             If dtTable.Rows(0)("userLastLogInTime").ToString() = "" Then
-                timestampofloginfail = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                userLastLogInTime = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
             Else
                 Try
-                    timestampofloginfail = Format(Convert.ToDateTime(dtTable.Rows(0)("userLastLogInTime").ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                    userLastLogInTime = Format(Convert.ToDateTime(dtTable.Rows(0)("userLastLogInTime").ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
                 Catch ex As Exception
-                    timestampofloginfail = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                    userLastLogInTime = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
                 End Try
-                Session("userlogtime") = timestampofloginfail
+                Session("userlogtime") = userLastLogInTime
             End If
 
-            Session_helper.UserLastLogInTime = timestampofloginfail
+            Session_helper.UserLastLogInTime = userLastLogInTime
             '----------------------------------------------------------------------------------
 
             Session_helper.isNaverChangeLoginName = dtTable.Rows(0)("isNaverChangeLoginName")
