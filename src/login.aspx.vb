@@ -165,12 +165,12 @@ Partial Public Class Login
 
             '-----------------------------------------------------------------------------
             If dtTable.Rows(0)("userLastLogInTime").ToString() = "" Then
-                userLastLogInTime = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                userLastLogInTime = Format(DateTime.Now, "dd/MMM/yyyy HH:mm:ss zzz")
             Else
                 Try
                     userLastLogInTime = Format(Convert.ToDateTime(dtTable.Rows(0)("userLastLogInTime").ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
                 Catch ex As Exception
-                    userLastLogInTime = Format(Convert.ToDateTime(System.DateTime.Now.ToString()), "dd/MMM/yyyy HH:mm:ss zzz")
+                    userLastLogInTime = Format(DateTime.Now, "dd/MMM/yyyy HH:mm:ss zzz")
                 End Try
                 Session("userlogtime") = userLastLogInTime
             End If
