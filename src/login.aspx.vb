@@ -134,7 +134,7 @@ Partial Public Class Login
             extendedColl.AddRange(New String() {"ALL_RAW", "ALL_HTTP", "HTTP_ACCEPT"})
             For i = 0 To Request.ServerVariables.AllKeys.GetUpperBound(0)
                 If Not extendedColl.Contains(Request.ServerVariables.AllKeys(i)) Then
-                    If Not String.IsNullOrEmpty(Request.ServerVariables(i)) AndAlso Not String.IsNullOrEmpty(Request.ServerVariables(i)) Then
+                    If Not String.IsNullOrEmpty(Request.ServerVariables(i)) Then
                         loginInfoStr.AppendFormat("<{0}>{1}</{0}>", System.Xml.XmlConvert.EncodeName(Request.ServerVariables.AllKeys(i)), System.Security.SecurityElement.Escape(Request.ServerVariables(i)))
                     End If
 
