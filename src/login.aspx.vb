@@ -110,7 +110,6 @@ Partial Public Class Login
 
     Protected Sub btnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
         Dim userLastLogInTime As DateTime
-        Dim str As New StringBuilder
         Dim IsNeverChangedPwd As Boolean
 
         Dim ds As New DataSet
@@ -263,7 +262,6 @@ Partial Public Class Login
             uxMessageInfo.Visible = True
             uxMessageInfo.Text = ex.Message
         Finally
-            str = Nothing
             ds = Nothing
         End Try
     End Sub
