@@ -118,9 +118,9 @@ Partial Public Class Login
         Try
 
             Session.Clear()
-            Dim clientservice3 As New AuthenticationClient
-            dstheme = clientservice3.getThemeDetails
-            clientservice3.Close()
+            Dim clientThemeService As New AuthenticationClient
+            dstheme = clientThemeService.getThemeDetails
+            clientThemeService.Close()
             If (dstheme.Tables.Count > 0 AndAlso dstheme.Tables(0).Rows.Count > 0) Then
                 Session("Theme") = dstheme.Tables(0).Rows(0)("ThemeName").ToString()
             End If
@@ -202,9 +202,9 @@ Partial Public Class Login
                 Return
             Else
                 Session("ParentLoginId") = authDS.Tables(2).Rows(0)("ParentLoginId")
-                Dim clientService2 As New AuthenticationClient
-                ds = clientService2.GetHdAccountsAndMenus(Session_helper.User.UserId, Session("ParentLoginId"))
-                clientService2.Close()
+                Dim clientAccountsService As New AuthenticationClient
+                ds = clientAccountsService.GetHdAccountsAndMenus(Session_helper.User.UserId, Session("ParentLoginId"))
+                clientAccountsService.Close()
 
                 Session("HelpDesk_AccountList") = ds
 
