@@ -31,7 +31,7 @@ Partial Public Class Login
         clt.Close()
 
         If (Not ConfigurationManager.AppSettings("CompanyName") Is Nothing) Then
-            uxCompanyName.Text = " " + ConfigurationManager.AppSettings("CompanyName").ToString()
+            uxCompanyName.Text = " " + ConfigurationManager.AppSettings("CompanyName")
             Me.Title = uxCompanyName.Text
             uxLoginCompanyName.Text = "Login to " + uxCompanyName.Text
         Else
@@ -69,7 +69,7 @@ Partial Public Class Login
             Try
                 If Not Request("erStr") Is Nothing Then
                     uxMessageInfo.Visible = True
-                    uxMessageInfo.Text = Server.HtmlEncode(Request("erStr").ToString())
+                    uxMessageInfo.Text = Server.HtmlEncode(Request("erStr"))
                 End If
 
                 Dim cstring As String
